@@ -15,6 +15,8 @@ Public Class Form1
 
     Public Sub New()
 
+        InitializeComponent()
+
         Call RefreshTrayArea()
 
         ' Create a simple tray menu with two items.

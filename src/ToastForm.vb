@@ -17,6 +17,7 @@ Public Class ToastForm
     Public Sub New(lifeTime As Integer, strRecipient As String, strSubject As String, dtmDateTime As Date, strType As String)
         ' This call is required by the designer.
         InitializeComponent()
+        animator = New FormAnimator(Me)
 
         ' Add any initialization after the InitializeComponent() call.
         lifeTimer.Interval = lifeTime
