@@ -165,12 +165,19 @@ Public Module basGlobals
         Dim strPostData As String = String.Empty
         Dim PostData As Object
         Dim strJSONResponse As String = String.Empty
+        Dim response As Object = Nothing
 
         Try
 
             strPostData = Trim(getJSONNotificationPostData())
 
             PostData = System.Text.Encoding.UTF8.GetBytes(strPostData)
+
+            ' The answer is left as a file, named by the time, for the next timer tick to show.
+            If SendRequestAndRetrieveResponse(PostURL, "POST", PostData, response) Then
+                strJSONResponse = New IO.StreamReader(CType(response, IO.Stream)).ReadToEnd()
+                IO.File.WriteAllText(CreateNotificationsInTempFolders() & "\" & Format(Date.Now, "yyyyMMddHHmmssfff") & ".json", strJSONResponse)
+            End If
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "basGlobals.REST_GetNotifications- Notifications EXE", MessageBoxButtons.OK, MessageBoxIcon.Error)
