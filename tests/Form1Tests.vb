@@ -1,0 +1,106 @@
+Public Class Form1Tests
+
+    <Fact>
+    Public Sub StartShowsTrayIconAndRunsTimer()
+        Dim app As New EmailCaddieNotifications.My.MyApplication()
+        app.GetType().GetMethod("OnCreateMainForm", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(app, Nothing)
+        Using form As Form1 = Member(app, "MainForm")
+            Dim trayIcon As NotifyIcon = Member(form, "trayIcon")
+            Assert.Equal("Email Caddie Notifications", trayIcon.Text)
+            Assert.True(trayIcon.Visible)
+            Assert.NotNull(trayIcon.Icon)
+            Assert.Equal({"View Online", "Exit"}, trayIcon.ContextMenu.MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text))
+
+            form.Show()
+            Application.DoEvents()
+            Dim tmrNotifications As Timer = Member(form, "_tmrNotifications")
+            Assert.True(tmrNotifications.Enabled)
+            Assert.Equal(60000, tmrNotifications.Interval)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExitEndsProgramAndHidesTrayIcon()
+        Dim form As Form1 = Nothing
+        Dim trayIcon As NotifyIcon = Nothing
+        ' The program runs on a thread of its own, as its own message loop ends there.
+        Dim program As New Threading.Thread(
+            Sub()
+                form = New Form1()
+                trayIcon = Member(form, "trayIcon")
+                Dim tmrUser As New Timer With {.Interval = 100, .Enabled = True}
+                AddHandler tmrUser.Tick, Sub() trayIcon.ContextMenu.MenuItems(1).PerformClick()
+                Application.Run(form)
+            End Sub)
+        program.Start()
+
+        Assert.True(program.Join(10000))
+        Assert.True(form.IsDisposed)
+        Assert.False(trayIcon.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub ViewOnlineOpensAutoLoginOrLoginPage()
+        Dim strAutoLogin As String = "https://www.tracking-portal.example/app/Account/Outlook?id=" & Convert.ToBase64String(Text.Encoding.Default.GetBytes("bob@example.com:secret")) & "&ReturnUrl=/app/email/consolidatedtimeline"
+        Dim strLogin As String = "https://www.tracking-portal.example/Account/Login"
+        Dim strWork As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
+        Dim strRecord As String = strWork & "/opened"
+        Dim strFolder As String = Environment.CurrentDirectory
+        ' Mono's shell execute gives up once it has found xdg-open, but it first runs the URL itself
+        ' when a program stands at that path in the working folder: a recorder put there for each
+        ' address sees what the browser is asked to open.
+        For Each strUrl In {strAutoLogin, strLogin}
+            Dim strPath As String = strWork & "/" & strUrl
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strPath))
+            IO.File.WriteAllText(strPath, "#!/bin/sh" & vbLf & "echo '" & strUrl & "' >> " & strRecord & vbLf)
+            Process.Start("chmod", "+x """ & strPath & """").WaitForExit()
+        Next
+        Environment.CurrentDirectory = strWork
+
+        Try
+            Using form As New Form1()
+                Dim viewOnline As MenuItem = DirectCast(Member(form, "trayIcon"), NotifyIcon).ContextMenu.MenuItems(0)
+
+                SetProfile("bob@example.com", "secret")
+                viewOnline.PerformClick()
+                SetProfile("bob@example.com", String.Empty)
+                viewOnline.PerformClick()
+
+                For i As Integer = 1 To 50
+                    If IO.File.Exists(strRecord) AndAlso IO.File.ReadAllLines(strRecord).Length = 2 Then Exit For
+                    Threading.Thread.Sleep(100)
+                Next
+                Assert.Equal({strAutoLogin, strLogin}, IO.File.ReadAllLines(strRecord))
+            End Using
+        Finally
+            Environment.CurrentDirectory = strFolder
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SetLastEventDateTimeStoresUtcNowInProfile()
+        SetProfile("bob@example.com", "secret")
+        Using form As New Form1()
+            Raise(form.btnSetLastEventDateTime, "OnClick")
+            Assert.InRange(Date.Parse(GetLastEventTime()), Date.UtcNow.AddSeconds(-5), Date.UtcNow)
+
+            ClearSettings()
+            Raise(form.btnSetLastEventDateTime, "OnClick")
+            Assert.Equal(DEFAULT_DATE_TIME, GetLastEventTime())
+            Assert.Null(GetAllSettings(gAppName, gSectionName))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SetMaxNumberOfEventsStoresTenAndSendsIt()
+        ClearSettings()
+        SaveSetting(gAppName, gSectionName, "intMaxNumberOfEvents", "3")
+        Using form As New Form1()
+            Raise(form.btnSetMaxNumberOfEvents, "OnClick")
+        End Using
+
+        Assert.Equal(10, GetMaxNumberOfEvents())
+        Assert.Contains("""intMaxNumberOfEvents"":""10""", getJSONNotificationPostData())
+    End Sub
+
+End Class
