@@ -2,41 +2,39 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub StartShowsTrayIconAndRunsTimer()
-        Dim app As New EmailCaddieNotifications.My.MyApplication()
-        app.GetType().GetMethod("OnCreateMainForm", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(app, Nothing)
-        Using form As Form1 = Member(app, "MainForm")
-            Dim trayIcon As NotifyIcon = Member(form, "trayIcon")
-            Assert.Equal("Email Caddie Notifications", trayIcon.Text)
-            Assert.True(trayIcon.Visible)
-            Assert.NotNull(trayIcon.Icon)
-            Assert.Equal({"View Online", "Exit"}, trayIcon.ContextMenu.MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text))
+        OnOwnThread(
+            Sub()
+                Dim app As New EmailCaddieNotifications.My.MyApplication()
+                app.GetType().GetMethod("OnCreateMainForm", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(app, Nothing)
+                Using form As Form1 = Member(app, "MainForm")
+                    Dim trayIcon As NotifyIcon = Member(form, "trayIcon")
+                    Assert.Equal("Email Caddie Notifications", trayIcon.Text)
+                    Assert.True(trayIcon.Visible)
+                    Assert.NotNull(trayIcon.Icon)
+                    Assert.Equal({"View Online", "Exit"}, trayIcon.ContextMenu.MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text))
 
-            form.Show()
-            Application.DoEvents()
-            Dim tmrNotifications As Timer = Member(form, "_tmrNotifications")
-            Assert.True(tmrNotifications.Enabled)
-            Assert.Equal(60000, tmrNotifications.Interval)
-        End Using
+                    form.Show()
+                    Dim tmrNotifications As Timer = Member(form, "_tmrNotifications")
+                    Assert.True(tmrNotifications.Enabled)
+                    Assert.Equal(60000, tmrNotifications.Interval)
+                End Using
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub ExitEndsProgramAndHidesTrayIcon()
-        Dim form As Form1 = Nothing
-        Dim trayIcon As NotifyIcon = Nothing
-        ' The program runs on a thread of its own, as its own message loop ends there.
-        Dim program As New Threading.Thread(
+        OnOwnThread(
             Sub()
-                form = New Form1()
-                trayIcon = Member(form, "trayIcon")
+                Dim form As New Form1()
+                Dim trayIcon As NotifyIcon = Member(form, "trayIcon")
                 Dim tmrUser As New Timer With {.Interval = 100, .Enabled = True}
                 AddHandler tmrUser.Tick, Sub() trayIcon.ContextMenu.MenuItems(1).PerformClick()
-                Application.Run(form)
-            End Sub)
-        program.Start()
 
-        Assert.True(program.Join(10000))
-        Assert.True(form.IsDisposed)
-        Assert.False(trayIcon.Visible)
+                Application.Run(form)
+
+                Assert.True(form.IsDisposed)
+                Assert.False(trayIcon.Visible)
+            End Sub)
     End Sub
 
     <Fact>

@@ -65,6 +65,25 @@ Module TestSupport
     End Sub
 
     ''' <summary>
+    ''' Runs the action on a thread of its own, whose message queue takes the late messages of the
+    ''' windows it shows with it; throws what the action throws.
+    ''' </summary>
+    Public Sub OnOwnThread(action As Action)
+        Dim failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+        Dim thread As New Threading.Thread(
+            Sub()
+                Try
+                    action()
+                Catch ex As Exception
+                    failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                End Try
+            End Sub)
+        thread.Start()
+        Assert.True(thread.Join(20000))
+        If failure IsNot Nothing Then failure.Throw()
+    End Sub
+
+    ''' <summary>
     ''' Runs one tick of Form1's timer and returns the notification dialog that it showed, or
     ''' Nothing. The dialog is closed by its Hide button when blnHide, else by its close box.
     ''' </summary>

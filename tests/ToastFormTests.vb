@@ -2,6 +2,10 @@ Public Class ToastFormTests
 
     <Fact>
     Public Sub SecondToastMovesFirstUpUntilItCloses()
+        OnOwnThread(AddressOf ShowTwoToasts)
+    End Sub
+
+    Private Sub ShowTwoToasts()
         Dim area As Rectangle = Screen.PrimaryScreen.WorkingArea
         Using first As New ToastForm(60000, "bob@example.com", "Report", Date.Now, "O"),
               second As New ToastForm(60000, "bob@example.com", String.Empty, Date.Now, "C")
