@@ -23,19 +23,6 @@ Namespace My.Resources
             End Get
         End Property
 
-        '''<summary>
-        '''  Overrides the current thread's CurrentUICulture property for all
-        '''  resource lookups using this strongly typed resource class.
-        '''</summary>
-        Friend Property Culture() As Global.System.Globalization.CultureInfo
-            Get
-                Return resourceCulture
-            End Get
-            Set
-                resourceCulture = value
-            End Set
-        End Property
-
         Friend ReadOnly Property glyphicons_51_link() As System.Drawing.Bitmap
             Get
                 Return CType(ResourceManager.GetObject("glyphicons_51_link", resourceCulture), System.Drawing.Bitmap)
