@@ -12,7 +12,7 @@ Public Module basJSON
 
         Try
             Dim oneMin As New TimeSpan(0, 1, 0)
-            strLastEventTime = Date.UtcNow.Subtract(oneMin).ToString("yyyy-MM-ddTHH:mm:ss")
+            strLastEventTime = Date.UtcNow.Subtract(oneMin).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture)
 
             SB.Append("{")
             SB.Append("""dtmLastEventTime""" & ":" & AddQuotes(strLastEventTime))

@@ -99,6 +99,15 @@ Public Class Form1Tests
 
         Assert.Equal(10, GetMaxNumberOfEvents())
         Assert.Contains("""intMaxNumberOfEvents"":""10""", getJSONNotificationPostData())
+
+        ' The last event time keeps the Gregorian year and colons in any culture.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("th-TH")
+        Try
+            Assert.Matches("""dtmLastEventTime"":""" & Date.UtcNow.Year & "-\d\d-\d\dT\d\d:\d\d:\d\d""", getJSONNotificationPostData())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
 End Class
