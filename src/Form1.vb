@@ -73,9 +73,9 @@ Public Class Form1
             ' Let's encode the username and password
             strCredentials = Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(strCredentials))
 
-            ' The id value is Base64 of "email:password" in the system ANSI encoding; "a:b"
-            ' becomes "YTpi".
-            strUrl = strUrl & "id=" & strCredentials & "&ReturnUrl=" & strReturnUrl
+            ' The id value is Base64 of "email:password" in the system ANSI encoding, escaped for
+            ' the query string; "a:b" becomes "YTpi" and "a:bc" becomes "YTpiYw%3D%3D".
+            strUrl = strUrl & "id=" & Uri.EscapeDataString(strCredentials) & "&ReturnUrl=" & strReturnUrl
 
             ' Let's open the users default browser
             System.Diagnostics.Process.Start(strUrl)

@@ -39,7 +39,7 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub ViewOnlineOpensAutoLoginOrLoginPage()
-        Dim strAutoLogin As String = "https://www.tracking-portal.example/app/Account/Outlook?id=" & Convert.ToBase64String(Text.Encoding.Default.GetBytes("bob@example.com:secret")) & "&ReturnUrl=/app/email/consolidatedtimeline"
+        Dim strAutoLogin As String = "https://www.tracking-portal.example/app/Account/Outlook?id=Ym9iQGV4YW1wbGUuY29tOnNlY3JldA%3D%3D&ReturnUrl=/app/email/consolidatedtimeline"
         Dim strLogin As String = "https://www.tracking-portal.example/Account/Login"
         Dim strWork As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
         Dim strRecord As String = strWork & "/opened"
