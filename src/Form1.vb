@@ -342,8 +342,10 @@ Public Class Form1
                             objNotificationDialog.lblOpens.Text = strNumOpens
                             objNotificationDialog.lbClicks.Text = strNumClicks
 
-                            ' Let's show the dialog
+                            ' Let's show the dialog; the timer waits while it is open
+                            _tmrNotifications.Stop()
                             objNotificationDialog.ShowDialog()
+                            _tmrNotifications.Start()
 
                             ' If the user closed the notification temporarily, then no notification
                             ' will appear for the next two minutes
@@ -352,10 +354,12 @@ Public Class Form1
                                 ' remaining files of this tick.
                                 If objNotificationDialog.CloseTemporarily Then
                                     objNotificationDialog.Close()
+                                    objNotificationDialog.Dispose()
                                     dtmHideNotification = Date.Now.AddMinutes(2)
                                     Exit Sub
                                 End If
                             End If
+                            objNotificationDialog.Dispose()
 
                         End If
 

@@ -42,6 +42,28 @@ Public Class NotificationTests
             Drop("Report", "C", "https://example.com/a/long/link")
             Assert.Equal("bob@example.com has clicked on https://example.com/... 10 minutes ago", Tick(form).lblContent.Text)
 
+            ' A dialog left open past the timer's interval stands alone; the next file follows it.
+            Dim tmrNotifications As Timer = Member(form, "_tmrNotifications")
+            Dim strSecond As String = Drop("Second", "O")
+            IO.File.Copy(strSecond, IO.Path.GetDirectoryName(strSecond) & "\first.json")
+            Dim intMostOpen As Integer = 0
+            Dim tmrUser As New Timer With {.Interval = 300, .Enabled = True}
+            AddHandler tmrUser.Tick,
+                Sub()
+                    Dim dialogs As DiffuseDlg.Notification() = Application.OpenForms.OfType(Of DiffuseDlg.Notification).ToArray()
+                    intMostOpen = Math.Max(intMostOpen, dialogs.Length)
+                    For Each dialog In dialogs
+                        dialog.Close()
+                    Next
+                End Sub
+            tmrNotifications.Interval = 10
+            tmrNotifications.Start()
+            Raise(tmrNotifications, "OnTick")
+            tmrNotifications.Stop()
+            tmrUser.Dispose()
+            Assert.Equal(1, intMostOpen)
+            Assert.Empty(IO.Directory.GetFiles(IO.Path.GetDirectoryName(strSecond)))
+
             ' Hide keeps the next notifications away, on disk, for two minutes.
             Drop("First", "O")
             Assert.NotNull(Tick(form, blnHide:=True))

@@ -101,8 +101,11 @@ Module TestSupport
                     dlgShown.Close()
                 End If
             End Sub
+        Dim tmrNotifications As Timer = Member(form, "_tmrNotifications")
         tmrCloser.Start()
-        Raise(Member(form, "_tmrNotifications"), "OnTick")
+        Raise(tmrNotifications, "OnTick")
+        ' The tick starts the timer again after its dialog; it is left stopped between ticks.
+        tmrNotifications.Stop()
         tmrCloser.Dispose()
         Return dlgShown
     End Function
