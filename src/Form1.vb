@@ -406,8 +406,8 @@ Public Class Form1
                 ' Get the number of days if the days is not 0
                 If ts.Days <> 0 Then
                     intDays = ts.Days
-                    ' Days of 1 or 2 both give "yesterday"; 3 days gives "3 days ago".
-                    If intDays > 2 Then
+                    ' 1 day gives "yesterday"; 2 days gives "2 days ago".
+                    If intDays > 1 Then
                         strElapsedTimeAgo = intDays & " days ago"
                     ElseIf intDays >= 1 Then
                         strElapsedTimeAgo = "yesterday"
