@@ -133,7 +133,7 @@ Public Class Form1
 
         ' This timer will stay active until the computer is turned off.
         ' Meaning if this form is set to hide (Visible= false), then the tick will still fire.
-        _tmrNotifications.Interval = 60000 ' 1 mintue
+        _tmrNotifications.Interval = INTERVAL ' 1 mintue
         _tmrNotifications.Start()
 
     End Sub
