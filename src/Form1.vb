@@ -388,8 +388,6 @@ Public Class Form1
     Default Public ReadOnly Property EventTimeAgo(dtmEvent As DateTime) As String
         Get
             Dim dblElapsedTime As Double = 0
-            Dim dtmTimeFromUtcNow As DateTime
-            Dim dtmEventTimeUTC As DateTime
             Dim strElapsedTime As String = String.Empty
             Dim strElapsedTimeAgo As String = String.Empty
             Dim intHours As Integer = 0
@@ -397,12 +395,9 @@ Public Class Form1
             Dim intDays As Integer = 0
 
             Try
-                dtmTimeFromUtcNow = DateTime.Now
-                dtmEventTimeUTC = dtmEvent
-
                 ' Both sides must be local time, since Now is local. A later event gives a
                 ' negative span.
-                Dim ts As TimeSpan = dtmTimeFromUtcNow.Subtract(dtmEventTimeUTC)
+                Dim ts As TimeSpan = DateTime.Now.Subtract(dtmEvent)
                 ' Get the number of days if the days is not 0
                 If ts.Days <> 0 Then
                     intDays = ts.Days
